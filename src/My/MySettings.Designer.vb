@@ -80,4 +80,8 @@ Namespace My
             End Set
         End Property
     End Class
+    
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings As MySettings = MySettings.Default
+    End Module
 End Namespace
