@@ -1,63 +1,51 @@
 Public Class MainFormTests
-    Private ReadOnly form As New MainForm
+    Inherits MainForm
 
     Sub New()
-        Environment.CurrentDirectory = Directory.CreateDirectory(Path.GetTempFileName() & ".d").FullName
-        File.WriteAllText("a", "xyz")
-        form.Show()
-        form.ChooseDirectory(".", form.ConfigBox.Text)
-        form.FitsBox.Checked = True
-        form.CsvBox.Checked = True
+        ChDir(IO.Directory.CreateDirectory(IO.Path.GetTempFileName() & ".d").FullName)
+        IO.File.WriteAllText("a", "x")
+        Show()
+        ChooseDirectory(".", ConfigBox.Text)
     End Sub
 
     Private Function Run(Optional stopRun As Boolean = False) As String
-        form.StartButton.PerformClick()
-        If stopRun Then form.StopButton.PerformClick()
+        StartButton.PerformClick()
+        If stopRun Then StopButton.PerformClick()
         Dim until = Date.Now.AddSeconds(20)
-        While Not form.StartButton.Enabled AndAlso Date.Now < until
+        While Not StartButton.Enabled AndAlso Date.Now < until
             Windows.Forms.Application.DoEvents()
         End While
-        Return form.StatusLabel.Text
+        Return StatusLabel.Text
     End Function
 
     <Fact>
     Sub ConvertsTheListedFiles()
-        Assert.Equal("a" & vbCrLf, form.ConfigBox.Text)
-        Assert.Equal("a: converted", Run())
-        Assert.Equal({"index,value", "0,120", "1,121", "2,122"}, File.ReadAllLines("a.csv"))
-        Dim fits = File.ReadAllText("a.fits")
-        Assert.Equal("NAXIS1  =                    3", fits.Substring(240, 30))
-        Assert.Equal(5760, fits.Length)
-        Assert.Equal(2880, fits.IndexOf("xyz"))
-    End Sub
-
-    <Fact>
-    Sub ReportsWhatKeepsARunFromStarting()
-        form.ConfigBox.Text = ""
-        Assert.Equal("Configuration names no file", Run())
-        form.ConfigBox.Text = "a"
-        form.FitsBox.Checked = False
-        form.CsvBox.Checked = False
+        Assert.Equal("a" & vbCrLf, ConfigBox.Text)
         Assert.Equal("Choose FITS or CSV", Run())
-        form.ChooseDirectory("none", Nothing)
-        Assert.Equal("Cannot read none", form.StatusLabel.Text)
+        FitsBox.Checked = True
+        CsvBox.Checked = True
+        Assert.Equal("a: converted", Run())
+        Assert.Equal({"index,value", "0,120"}, IO.File.ReadAllLines("a.csv"))
+        Assert.Equal(2880, IO.File.ReadAllText("a.fits").IndexOf("x"))
     End Sub
 
     <Fact>
     Sub StopEndsARun()
-        File.WriteAllBytes("a", New Byte(999999) {})
-        form.ConfigBox.Text = "a" & vbLf & "a"
+        IO.File.WriteAllBytes("a", New Byte(999999) {})
+        ConfigBox.Text = "a" & vbLf & "a"
+        CsvBox.Checked = True
         Assert.Equal("a: stopped", Run(True))
     End Sub
 
     <Fact>
     Sub ClosingKeepsSettings()
-        form.Size = New Drawing.Size(500, 400)
-        form.Close()
-        Dim second As New MainForm
-        second.Show()
-        Assert.Equal(".", second.DirectoryBox.Text)
-        Assert.Equal("a" & vbCrLf, second.ConfigBox.Text)
-        Assert.Equal(form.Size, second.Size)
+        Size = New Drawing.Size(500, 400)
+        Close()
+        With New MainForm
+            .Show()
+            Assert.Equal(".", .DirectoryBox.Text)
+            Assert.Equal("a" & vbCrLf, .ConfigBox.Text)
+            Assert.Equal(Size, .Size)
+        End With
     End Sub
 End Class

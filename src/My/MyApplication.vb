@@ -2,7 +2,7 @@ Namespace My
     Partial Friend Class MyApplication
         Protected Overrides Sub OnCreateMainForm()
             SaveMySettingsOnExit = True
-            MainForm = New ConvertSpaceballFiles.MainForm
+            MainForm = My.Forms.MainForm
         End Sub
     End Class
 End Namespace
