@@ -51,7 +51,7 @@ Public Class MainForm
     End Sub
 
     Private Sub MainForm_FormClosing() Handles Me.FormClosing
-        If library <> Nothing Then DeleteHandle(library)
+        If library <> Nothing Then ProcessStop(library) : DeleteHandle(library)
         My.Settings.LastDirectory = DirectoryBox.Text
         My.Settings.LastConfig = ConfigBox.Text
         My.Settings.LastSize = Size
