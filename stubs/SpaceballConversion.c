@@ -15,7 +15,7 @@ typedef struct {
 } Handle;
 
 static void put(VARIANT *v, const char *s) {
-	unsigned n = strlen(s), *b = malloc(4 + 2 * n + 2);
+	unsigned n = strlen(s), *b = malloc(2 * n + 6);
 	unsigned short *u = v->value = b + 1;
 	for (unsigned i = 0; i <= n; i++) u[i] = (unsigned char)s[i];
 	*b = 2 * n, v->vt = 8;

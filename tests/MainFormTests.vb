@@ -39,7 +39,7 @@ Public Class MainFormTests
 
     <Fact>
     Sub ClosingKeepsSettings()
-        Size = New Drawing.Size(500, 400)
+        Width = 500
         Close()
         With New MainForm
             .Show()
