@@ -32,8 +32,8 @@ Public Class MainForm
 
     Private Sub StartButton_Click() Handles StartButton.Click
         ChooseDirectory(DirectoryBox.Text, Nothing)
-        If library = Nothing Then
-        ElseIf SetConfigString(library, ConfigBox.Text) = 0 Then
+        If library = Nothing Then Return
+        If SetConfigString(library, ConfigBox.Text) = 0 Then
             StatusLabel.Text = "Configuration names no file"
         ElseIf SetOutputType(library, FitsBox.Checked, CsvBox.Checked) = 0 Then
             StatusLabel.Text = "Choose FITS or CSV"
